@@ -1,0 +1,183 @@
+Imports EnvDTE
+Imports EnvDTE80
+Imports EnvDTE90
+Imports System
+Imports VSLangProj
+Imports VSLangProj80
+
+Module PropToText
+    Private Const FX_PFX = "PFX_"
+    Private mValueArr(128) As String
+    Private Function ChkXamarin(ByVal sName As String, ByVal KeyWorf() As String) As Boolean
+        Dim I As Integer
+        For I = 0 To KeyWorf.Length - 1
+            If pStrInbStr(sName, KeyWorf(I)) > 0 Then ChkXamarin = True : Exit Function
+        Next
+        Return False
+    End Function
+
+    Private Function SetNonLineData(ByVal Title As String, ByVal LineData As String) As String
+        Dim s As String
+        ' An empty value or an empty label drops the whole line rather than writing a half-filled
+        ' one.
+        If LineData = "" Then Return ""
+        s = iGetLgIniFileNerr(Title)
+        If s = "" Then
+            Return ""
+        End If
+        Return s & vbTab & LineData & vbCrLf
+    End Function
+
+    '   プロパティから持っているプロパティをテキストにする
+    '   WebReferences用
+    Private Sub SetPropertyData(ByVal nProperties As Properties, ByRef s As String)
+        ' A property that throws on read is skipped and the rest are still written.
+        On Error Resume Next
+        Dim A As String
+        Dim nProperty As EnvDTE.Property
+        For Each nProperty In nProperties
+            If nProperty.Value IsNot Nothing Then
+                A = nProperty.Value.ToString
+                A = SetIndexToValue(FX_PFX & nProperty.Name, A)
+                s = s & SetNonLineData(FX_PFX & nProperty.Name, A)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' With no matching entry the raw value is returned unchanged. On a match the lookup key is the
+    ''' entry name joined to the raw value, e.g. "PFX_UrlBehavior" and "0" give "PFX_UrlBehavior0".
+    ''' </summary>
+    Private Function SetIndexToValue(ByVal nPropertyName As String, ByVal Value As String) As String
+        Dim P As Integer
+        ' Slot 0 is never filled, so the scan starts at 1; slots past the filled ones hold
+        ' Nothing.
+        For P = 1 To UBound(mValueArr)
+            If Not pStrArg1LCmp(nPropertyName, mValueArr(P)) Then
+                Value = iGetLgIniFileNerr(mValueArr(P) & Value)
+                Return Value
+            End If
+        Next
+        Return Value
+    End Function
+    Private Sub SetmValueArr()
+        Dim P As Integer = 1
+        mValueArr(P) = "PFX_OutputType" : P = P + 1
+        mValueArr(P) = "PFX_WebAccessMethod" : P = P + 1
+        mValueArr(P) = "PFX_DefaultClientScript" : P = P + 1
+        mValueArr(P) = "PFX_DefaultTargetSchema" : P = P + 1
+        mValueArr(P) = "PFX_DefaultHTMLPageLayout" : P = P + 1
+        mValueArr(P) = "PFX_OptionStrict" : P = P + 1
+        mValueArr(P) = "PFX_OptionExplicit" : P = P + 1
+        mValueArr(P) = "PFX_OptionCompare" : P = P + 1
+        mValueArr(P) = "PFX_ProjectType" : P = P + 1
+        mValueArr(P) = "PFX_PreferredLanguage" : P = P + 1
+        mValueArr(P) = "PFX_OnStartUp" : P = P + 1
+        mValueArr(P) = "PFX_ViewSourceIn" : P = P + 1
+        mValueArr(P) = "PFX_IndentStyle" : P = P + 1
+        mValueArr(P) = "PFX_UrlBehavior" : P = P + 1
+    End Sub
+
+    ''' <summary>
+    ''' Returns Nothing when there is no web references folder or the output file cannot be opened,
+    ''' otherwise the count of collected paths.
+    ''' </summary>
+    Public Function PutWebData(ByVal nProject As Project, ByVal WebClassFName() As String) As Object
+        Dim NN As Integer
+        Dim s As String
+        Dim vBehavior As String
+        Dim p As VSProject
+        Dim objItem As ProjectItem
+        Dim WRPItem1 As ProjectItem
+        Dim WRPItem2 As ProjectItem
+        Dim fno As Short
+        If IsWebProject2005(nProject) Then
+            ' A project without App_WebReferences leaves WRPItem1 as Nothing instead of raising.
+            On Error Resume Next
+            WRPItem1 = nProject.ProjectItems.Item("App_WebReferences")
+        Else
+            p = nProject.Object
+            WRPItem1 = p.WebReferencesFolder
+        End If
+        If WRPItem1 Is Nothing Then
+            Return Nothing
+        End If
+        fno = FreeFile()
+        If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", fno) <> 0 Then Return Nothing
+        For Each WRPItem2 In WRPItem1.ProjectItems
+            ' Columns two to four differ by project type, so readers of WebRefer.txt must know
+            ' which layout was written.
+            If IsWebProject2005(nProject) Then ''2005
+                s = C_VIN _
+                & GetProp(WRPItem2.Properties, "FileName") & vbTab _
+                & GetProp(WRPItem2.Properties, "MergeInProgress") & vbTab _
+                & GetProp(WRPItem2.Properties, "CodeLanguage") & vbTab _
+                & GetProp(WRPItem2.Properties, "RelativeURL") & vbTab _
+                & GetProp(WRPItem2.Properties, "URL") & vbTab _
+                & GetProp(WRPItem2.Properties, "FolderType") & vbTab _
+                & GetProp(WRPItem2.Properties, "FullPath")
+            Else
+                vBehavior = SetIndexToValue("PFX_UrlBehavior", GetProp(WRPItem2.Properties, "UrlBehavior"))
+                s = C_VIN _
+                & GetProp(WRPItem2.Properties, "FileName") & vbTab _
+                & vBehavior & vbTab _
+                & GetProp(WRPItem2.Properties, "WebReference") & vbTab _
+                & GetProp(WRPItem2.Properties, "LocalPath") & vbTab _
+                & GetProp(WRPItem2.Properties, "URL") & vbTab _
+                & GetProp(WRPItem2.Properties, "DefaultNamespace") & vbTab _
+                & GetProp(WRPItem2.Properties, "FullPath")
+            End If
+            PrintLine(fno, s)
+
+            For Each objItem In WRPItem2.ProjectItems
+                Dim FFF As String = GetProp(objItem.Properties, "FullPath")
+                Dim TTT As String = GetProp(objItem.Properties, "CustomToolOutput")
+                ' And evaluates all three operands, so CheckTargetFile is called even when TTT is
+                ' empty.
+                If FFF <> "" And TTT <> "" And CheckTargetFile(TTT) Then
+                    ' Once WebClassFName is full, the inner loop ends at the next qualifying item,
+                    ' so that item and the rest of this reference's files are not written; later
+                    ' references still get their header line.
+                    If UBound(WebClassFName) = NN Then
+                        Exit For
+                    End If
+                    NN = NN + 1
+                    ' Slot 0 is never filled: entries start at index 1, and NN ends as the count
+                    ' of paths stored.
+                    WebClassFName(NN) = pStrDirName(FFF) & "\" & TTT
+                End If
+                s = GetProp(objItem.Properties, "FileName") & vbTab _
+                & GetProp(objItem.Properties, "CustomTool") & vbTab _
+                & GetProp(objItem.Properties, "CustomToolNamespace") & vbTab _
+                & TTT & vbTab _
+                & FFF & vbTab _
+                & GetProp(objItem.Properties, "Extension") & vbTab _
+                & GetProp(objItem.Properties, "Filesize") & vbTab _
+                & GetProp(objItem.Properties, "LocalPath") & vbTab _
+                & GetProp(objItem.Properties, "URL") & vbTab _
+                & GetProp(objItem.Properties, "HTMLTitle") & vbTab _
+                & GetProp(objItem.Properties, "Author") & vbTab _
+                & GetProp(objItem.Properties, "DateCreated") & vbTab _
+                & GetProp(objItem.Properties, "DateModified") & vbTab _
+                & GetProp(objItem.Properties, "ModifiedBy") & vbTab _
+                & GetProp(objItem.Properties, "SubType") & vbTab _
+                & GetProp(objItem.Properties, "IsCustomToolOutput") & vbTab _
+                & GetProp(objItem.Properties, "IsDependentFile") & vbTab _
+                & GetProp(objItem.Properties, "IsLink") & vbTab _
+                & GetProp(objItem.Properties, "IsDesignTimeBuildInput")
+                PrintLine(fno, s)
+            Next
+        Next
+        FileClose(fno)
+        Return NN
+    End Function
+
+    Private Function GetProp(ByVal nProperties As Properties, ByVal PropertyName As String) As String
+        ' Errors are swallowed so a property the item lacks does not stop the export.
+        On Error Resume Next
+        If nProperties.Item(PropertyName).Value Is Nothing Then
+            Return ""
+        End If
+        Return nProperties.Item(PropertyName).Value.ToString
+    End Function
+End Module
