@@ -50,9 +50,7 @@ Module Module1
     Public Const SWP_SHOWWINDOW As Short = &H40S
     Public Const SWP_NOMOVE As Short = 2
     Public Const SWP_NOSIZE As Short = 1
-    Declare Function SetWindowPos Lib "user32" (ByVal hwnd As Integer, ByVal hWndInsertAfter As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
 
-    Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
 
 #Region "環 境 表 示 VBPプ ロ ジ ェ ク ト 　デ ー タ"
 
@@ -802,6 +800,37 @@ NEXT_SOURCEFILE:
     Private Sub aPutVbpDataEnd()
 
     End Sub
+
+    ''' <summary>
+    ''' Takes the tab and indent sizes from the host's text editor options for the language.
+    ''' </summary>
+    Private Sub SetTabSize(ByVal applicationObject As EnvDTE.DTE)
+        Dim iProps As EnvDTE.Properties
+        iProps = applicationObject.Properties("TextEditor", IIf(gLangVB, "Basic", "CSharp"))
+        gTabSize = iProps.Item("TabSize").Value
+        gIndentSize = iProps.Item("IndentSize").Value
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the HotDocument program: reads the status key (ADDINEXECSTAT) until it shows
+    ''' ExitStat, waiting ssleep(SleepTime) between reads. ReadCount is the number of reads in a row
+    ''' that must show ExitStat before the wait ends (1: the first such read). Gives up after
+    ''' ADDINEXITTIME seconds and then returns False.
+    ''' </summary>
+    Private Function aWaitAddIn2HotDoc(ByVal ExitStat As Short, ByVal SleepTime As Short, ByVal ReadCount As Integer) As Boolean
+        Dim iSeen As Integer
+        Dim iLimit As Date = Now.AddSeconds(gAddInExitTime)
+        Do
+            If Val(iGetHdIniFile(ADDINEXECSTAT)) = ExitStat Then
+                iSeen = iSeen + 1
+                If iSeen >= ReadCount Then Return (True)
+            Else
+                iSeen = 0
+            End If
+            If Now > iLimit Then Return (False)
+            Call ssleep(SleepTime)
+        Loop
+    End Function
 
     ''' <summary>
     ''' This is an exchange sort on tProjPName, case-insensitive and starting at index 1; tProjFName

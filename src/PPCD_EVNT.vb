@@ -17,8 +17,6 @@ Module Lib_Renamed
     Private Const LPSZXDATA As String = "HotDocX"
     Private Const LANG_ERR_MSG As String = "ERRPR:Lang message file information"
     '********* HOTCATGRY.Iniファイルを取り扱う為の定数定義
-    Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
-    Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Public Enum IniFileTypes
 		VIniFileType
 		JIniFileType

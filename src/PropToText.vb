@@ -79,6 +79,26 @@ Module PropToText
     End Sub
 
     ''' <summary>
+    ''' Writes the project's properties to the .VNF file, one "label TAB value" line each. With
+    ''' EXECSTAT digit 22 the debug report is written too. False when the file can't be opened.
+    ''' </summary>
+    Public Function aPutVbpInfo(ByVal applicationObject As DTE, ByVal nProject As Project, ByVal VnfFileName As String) As Boolean
+        Dim s As String = ""
+        Dim fno As Short
+        Call SetmValueArr()
+        Call SetPropertyData(nProject.Properties, s)
+        fno = FreeFile()
+        If sOpenOutput(VnfFileName, fno) Then
+            Call ePutExBoxOK("E_TMPFILEOPEN", VnfFileName, Err.Number)
+            Return False
+        End If
+        Print(fno, s)
+        FileClose(fno)
+        If mCheckExecStat(X_ADDINPUTTEST) Then Call TestPut(applicationObject, nProject, VnfFileName)
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Returns Nothing when there is no web references folder or the output file cannot be opened,
     ''' otherwise the count of collected paths.
     ''' </summary>

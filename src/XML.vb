@@ -77,6 +77,7 @@ Friend Module XML
         ' If mkElement fails, this returns Nothing. PrintXMLSourceData then has no parent to
         ' append to.
         On Error Resume Next
+        Call PrintXMLDTEProject(ProjectEmt, nProject)
         Return mkElement(ProjectEmt, "ProjectItems")
 
     End Function

@@ -122,7 +122,7 @@ Partial Module zzDebug
             If TypeOf (sItem.Project) Is Project Then
                 strReturn = strReturn & " Project-" & sItem.Project.Name & vbCrLf
             ElseIf TypeOf (sItem.ProjectItem) Is ProjectItem Then
-                strReturn = strReturn & sItem.ProjectItem(1) & vbCrLf
+                strReturn = strReturn & sItem.ProjectItem.Name & vbCrLf
             End If
         Next
         MsgBox("You selected: " & strReturn)
@@ -256,6 +256,15 @@ Partial Module zzDebug
         Call PutLog(s, buf)
 
         Exit Sub
+    End Sub
+
+    ''' <summary>
+    ''' Appends a heading naming Category and Page, then that option page's properties. A page the
+    ''' host lacks raises before anything more is added.
+    ''' </summary>
+    Public Sub TestPutProp(ByVal applicationObject As DTE, ByVal Category As String, ByVal Page As String, ByRef s As String)
+        s = s & "[" & Category & " : " & Page & "]" & vbCrLf
+        zPrintProperty(applicationObject.Properties(Category, Page), s)
     End Sub
 
     ''' <summary>
