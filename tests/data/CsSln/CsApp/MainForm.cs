@@ -1,0 +1,12 @@
+using System.Windows.Forms;
+
+namespace CsApp
+{
+    public partial class MainForm : Form
+    {
+        public MainForm()
+        {
+            InitializeComponent();
+        }
+    }
+}
