@@ -65,9 +65,12 @@ Module WinApi
         Return WriteIniLines(lpFileName, Lines)
     End Function
 
+    ''' <summary>The file is shared for reading and writing, as the HotDocument program reads it too.</summary>
     Private Function ReadIniLines(ByVal FileName As String) As String()
         Try
-            Return System.IO.File.ReadAllLines(IniPath(FileName), mUtf8)
+            Using Reader As New System.IO.StreamReader(New System.IO.FileStream(IniPath(FileName), System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite), mUtf8)
+                Return Reader.ReadToEnd().Replace(vbCrLf, vbLf).TrimEnd(ControlChars.Lf).Split(ControlChars.Lf)
+            End Using
         Catch
             Return New String() {}
         End Try
@@ -75,7 +78,9 @@ Module WinApi
 
     Private Function WriteIniLines(ByVal FileName As String, ByVal Lines As System.Collections.Generic.List(Of String)) As Integer
         Try
-            System.IO.File.WriteAllLines(IniPath(FileName), Lines.ToArray(), mUtf8)
+            Using Writer As New System.IO.StreamWriter(New System.IO.FileStream(IniPath(FileName), System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite), mUtf8)
+                Writer.Write(String.Join(vbCrLf, Lines) & vbCrLf)
+            End Using
             Return 1
         Catch
             Return 0

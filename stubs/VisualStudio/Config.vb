@@ -73,7 +73,8 @@ Public Class VsReference
     Public Sub New(ByVal Include As String, ByVal HintPath As String)
         MyBase.New(GetType(VSLangProj.Reference))
         Dim Parts() As String = Include.Split(","c)
-        Name = System.IO.Path.GetFileNameWithoutExtension(Parts(0).Trim().Replace("\"c, "/"c))
+        Name = Parts(0).Trim()
+        If Name.Contains("\") Then Name = System.IO.Path.GetFileNameWithoutExtension(Name.Replace("\"c, "/"c))
         Description = Name
         Path = HintPath
         For Each Part As String In Parts.Skip(1)
