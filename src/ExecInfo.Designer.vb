@@ -50,7 +50,7 @@ Partial Class ExecInfo
         'ExecInfo
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
-        Me.ClientSize = New System.Drawing.Size(300, 60)
+        Me.ClientSize = New System.Drawing.Size(360, 90)
         Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblExecInfo})
         Me.ControlBox = False
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog

@@ -30,6 +30,7 @@ Public Module DevEnvMain
         If Prepare IsNot Nothing Then Prepare(Dte)
         Dim AddInObject As New VsAddIn(ADDIN_PROGID)
         Dim AddIn As New HotDocument.HotDocument.Connect()
+        Call RegisterAddIn(Dte.Version)
         Dim Custom As Array = New Object() {}
         AddIn.OnConnection(Dte.AsProxy(), Extensibility.ext_ConnectMode.ext_cm_Startup, AddInObject.AsProxy(), Custom)
         Dim Result As Integer = If(CommandName = "", 0, 1)
@@ -46,4 +47,15 @@ Public Module DevEnvMain
         AddIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Custom)
         Return Result
     End Function
+
+    ''' <summary>
+    ''' Lists the add-in under PreloadAddinStateManaged, as Visual Studio does for the add-ins it
+    ''' knows (its ProgID and add-in file), unless it is listed already.
+    ''' </summary>
+    Private Sub RegisterAddIn(ByVal Version As String)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\VisualStudio\" & Version & "\PreloadAddinStateManaged")
+            If Key.GetValueNames().Any(Function(ValueName) ValueName.Split(";"c)(0) = ADDIN_PROGID) Then Exit Sub
+            Key.SetValue(ADDIN_PROGID & ";" & GetType(HotDocument.HotDocument.Connect).Assembly.Location, 0, Microsoft.Win32.RegistryValueKind.DWord)
+        End Using
+    End Sub
 End Module
