@@ -18,7 +18,7 @@ Public Class VsConfiguration
         For Each Prop As XElement In Group.Elements()
             Properties.Add(Prop.Name.LocalName, Prop.Value)
         Next
-        Dim OutputPath As String = CStr(Properties.Items.Cast(Of VsProperty)().Where(Function(P) P.Name = "OutputPath").Select(Function(P) P.Value).FirstOrDefault())
+        Dim OutputPath As String = Properties.Value("OutputPath")
         Dim AssemblyName As String = Project.PropertyValue("AssemblyName")
         If AssemblyName = "" Then AssemblyName = Path.GetFileNameWithoutExtension(Project.FullName.Replace("\"c, "/"c))
         Dim Built As String = Win(Native(Project.Dir, If(OutputPath, "bin\" & ConfigurationName & "\"))) & "\" & AssemblyName & If(Project.PropertyValue("OutputType") = "2", ".dll", ".exe")

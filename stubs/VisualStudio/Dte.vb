@@ -56,6 +56,11 @@ Public Class VsProperties
     Public Sub Add(ByVal Name As String, ByVal Value As Object)
         Items.Add(New VsProperty(Name, Value))
     End Sub
+
+    ''' <summary>The value of the first property of that name as text, Nothing when there is none.</summary>
+    Public Function Value(ByVal Name As String) As String
+        Return CStr(Items.Cast(Of VsProperty)().Where(Function(P) P.Name = Name).Select(Function(P) P.Value).FirstOrDefault())
+    End Function
 End Class
 
 Public Class VsWindow

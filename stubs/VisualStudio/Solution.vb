@@ -98,10 +98,7 @@ Public Class VsProject
     End Function
 
     Public Function PropertyValue(ByVal PropName As String) As String
-        For Each Prop As VsProperty In Properties.Items
-            If Prop.Name = PropName Then Return CStr(Prop.Value)
-        Next
-        Return ""
+        Return If(Properties.Value(PropName), "")
     End Function
 
     Private Shared Function ToEnumValue(ByVal PropName As String, ByVal Value As String) As Object
@@ -293,11 +290,11 @@ Public Class VsDocument
         End Get
     End Property
 
+    ''' <summary>Closes its windows; closing the last one closes the document.</summary>
     Public Sub Close(Optional ByVal SaveChanges As vsSaveChanges = vsSaveChanges.vsSaveChangesNo)
         For Each DocWindow As VsWindow In Item.ContainingProject.Dte.Windows.Items.OfType(Of VsWindow)().Where(Function(W) W.Document Is Me).ToList()
             DocWindow.Close(SaveChanges)
         Next
-        Item.Document = Nothing
     End Sub
 
     Private mLines() As String
