@@ -6,8 +6,13 @@ Imports System.Runtime.Remoting.Messaging
 Imports System.Runtime.Remoting.Proxies
 Imports Microsoft.VisualBasic.CompilerServices
 
-''' <summary>A backing object: Face is the EnvDTE interface its proxy stands for.</summary>
+''' <summary>
+''' A backing object: Face is the EnvDTE interface its proxy stands for. Its proxy is made for its
+''' own class, so that Visual Basic's late binder, which looks members up on GetType(), finds them
+''' whatever interfaces the proxy was cast to before.
+''' </summary>
 Public MustInherit Class StandIn
+    Inherits MarshalByRefObject
     Public Face As Type
     Private mProxy As Object
 
@@ -40,7 +45,7 @@ Public Class DteProxy
     Public ReadOnly Target As StandIn
 
     Public Sub New(ByVal Backing As StandIn)
-        MyBase.New(Backing.Face)
+        MyBase.New(Backing.GetType())
         Target = Backing
     End Sub
 
@@ -62,7 +67,11 @@ Public Class DteProxy
             Next
             Dim Result As Object = Nothing
             Dim Name As String = CallMsg.MethodName
-            If Method.DeclaringType Is GetType(Object) Then
+            If Name = "FieldGetter" Then
+                ' The late binder's read of a backing field: (type name, field name, ByRef value).
+                Dim Field As FieldInfo = Target.GetType().GetField(CStr(Plain(1)))
+                Args(2) = ToFace(Field.GetValue(Target), Field.FieldType)
+            ElseIf Method.DeclaringType Is GetType(Object) Then
                 Result = Method.Invoke(Target, Plain)
             ElseIf Name.StartsWith("set_") OrElse Name.StartsWith("let_") Then
                 NewLateBinding.LateSet(Target, Nothing, Name.Substring(4), Plain, Nothing, Nothing)
