@@ -4,9 +4,15 @@ Public Class VbExport
     Public ReadOnly Result As Integer = Host.Run("VbSln/VbSln.sln", AddInHost.VB_COMMAND)
 End Class
 
+''' <summary>One export of the C# test solution, with the debug report.</summary>
 Public Class CsExport
     Public ReadOnly Host As New AddInHost()
-    Public ReadOnly Result As Integer = Host.Run("CsSln/CsSln.sln", AddInHost.CS_COMMAND)
+    Public ReadOnly Result As Integer
+
+    Public Sub New()
+        Host.SetExecStat(20, 21, 22)
+        Result = Host.Run("CsSln/CsSln.sln", AddInHost.CS_COMMAND)
+    End Sub
 End Class
 
 Public Class VbExportTests
@@ -133,5 +139,14 @@ Public Class CsExportTests
         Assert.Contains("//引数: args The arguments.", Bas)
         Assert.Contains("[[●○End○Public○Program○10○CsApp.Program○○]]    }", Bas)
         Assert.Contains("[[●○MemSub○○Left○○CsApp.Program.Pair.Left○○]]            public int Left;", Bas)
+    End Sub
+
+    <Fact>
+    Public Sub DebugReportTellsTheBaseClassFromTheProjectsInterfaces()
+        Dim Log As String = File.ReadAllText(Path.Combine(AddInHost.DocDir, "CsApp_LOG.TXT"))
+        Assert.Contains(" [CsApp.MainForm : Form][要素2]", Log)
+        Assert.Contains(" [CsApp.MainForm : IRunner][要素1]", Log)
+        Assert.DoesNotContain("IRunner][要素2]", Log)
+        Assert.Contains(" [CsApp.Program : Serializable][要素6-1]", Log)
     End Sub
 End Class

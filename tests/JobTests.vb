@@ -145,6 +145,13 @@ Public Class JobTests
         Assert.Contains("[Web References:1]", Log)
         Assert.Contains(" [●][FileName : [Form1.vb]", Log)
         Assert.Contains("SubType : [Form]", Log)
+        ' The class details: the base from the designer file's Inherits, the members of each part.
+        Assert.Contains(" [Form1 : Form][要素2]", Log)
+        Assert.Contains(" [Form1 : btnOK_Click][要素3]", Log)
+        Assert.Contains(" [Form1 : InitializeComponent][要素3]", Log)
+        ' A configuration without DefineConstants still gets its line, Release as well as Debug.
+        Dim LibLog As String = File.ReadAllText(Path.Combine(AddInHost.DocDir, "VbLib_LOG.TXT"))
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(LibLog, "^DefineConstants : \r?$", Text.RegularExpressions.RegexOptions.Multiline).Count)
     End Sub
 
     <Fact>

@@ -47,6 +47,12 @@ Public Class VsCodeElement
     Public ProjectItem As VsProjectItem
     Public Getter As VsCodeElement
     Public Setter As VsCodeElement
+    ''' <summary>What a class names: its base, its interfaces, its attributes; none derive from it here.</summary>
+    Public ReadOnly Bases As New VsCollection(GetType(CodeElements))
+    Public ReadOnly ImplementedInterfaces As New VsCollection(GetType(CodeElements))
+    Public ReadOnly Attributes As New VsCollection(GetType(CodeElements))
+    Public ReadOnly DerivedTypes As New VsCollection(GetType(CodeElements))
+    Public ReadOnly ExtenderNames As Object = New Object() {}
 
     Private Shared ReadOnly Faces As New Dictionary(Of vsCMElement, Type) From {
         {vsCMElement.vsCMElementNamespace, GetType(CodeNamespace)}, {vsCMElement.vsCMElementClass, GetType(CodeClass)},
@@ -55,7 +61,7 @@ Public Class VsCodeElement
         {vsCMElement.vsCMElementFunction, GetType(CodeFunction)}, {vsCMElement.vsCMElementDeclareDecl, GetType(CodeFunction)},
         {vsCMElement.vsCMElementProperty, GetType(CodeProperty)}, {vsCMElement.vsCMElementVariable, GetType(CodeVariable)},
         {vsCMElement.vsCMElementDelegate, GetType(CodeDelegate)}, {vsCMElement.vsCMElementEvent, GetType(EnvDTE80.CodeEvent)},
-        {vsCMElement.vsCMElementParameter, GetType(CodeParameter)}}
+        {vsCMElement.vsCMElementParameter, GetType(CodeParameter)}, {vsCMElement.vsCMElementAttribute, GetType(CodeAttribute)}}
 
     Public Sub New(ByVal ElementKind As vsCMElement, ByVal ElementName As String, ByVal Container As String, ByVal Node As SyntaxNode, ByVal Item As VsProjectItem)
         MyBase.New(Faces(ElementKind))
@@ -87,6 +93,12 @@ Public Class VsCodeElement
     Public ReadOnly Property Type As VsTypeRef
         Get
             Return New VsTypeRef(TypeText)
+        End Get
+    End Property
+
+    Public ReadOnly Property Children As VsCollection
+        Get
+            Return Members
         End Get
     End Property
 
@@ -193,6 +205,15 @@ Public Class VsFileCodeModel
                 Dim Block = CType(Node, VBS.TypeBlockSyntax)
                 Dim Kind As vsCMElement = If(TypeOf Node Is VBS.ModuleBlockSyntax, vsCMElement.vsCMElementModule, If(TypeOf Node Is VBS.StructureBlockSyntax, vsCMElement.vsCMElementStruct, If(TypeOf Node Is VBS.InterfaceBlockSyntax, vsCMElement.vsCMElementInterface, vsCMElement.vsCMElementClass)))
                 Element = NewElement(Kind, Block.BlockStatement.Identifier.ValueText, Container, Node, Target, Block.BlockStatement.Modifiers, ContainerKind)
+                For Each BaseType As VBS.TypeSyntax In Block.Inherits.SelectMany(Function(S) S.Types)
+                    AddReference(vsCMElement.vsCMElementClass, BaseType, Element.Bases)
+                Next
+                For Each Implemented As VBS.TypeSyntax In Block.Implements.SelectMany(Function(S) S.Types)
+                    AddReference(vsCMElement.vsCMElementInterface, Implemented, Element.ImplementedInterfaces)
+                Next
+                For Each Attribute As VBS.AttributeSyntax In Block.BlockStatement.AttributeLists.SelectMany(Function(L) L.Attributes)
+                    AddReference(vsCMElement.vsCMElementAttribute, Attribute.Name, Element.Attributes)
+                Next
                 AddMembers(Block.Members, Element.FullName, Element.Members, Element.Kind)
             Case TypeOf Node Is VBS.EnumBlockSyntax
                 Dim Block = CType(Node, VBS.EnumBlockSyntax)
@@ -259,6 +280,27 @@ Public Class VsFileCodeModel
         End Select
     End Sub
 
+    ''' <summary>A type or attribute as written, without its type arguments.</summary>
+    Private Shared Function WrittenName(ByVal Node As SyntaxNode) As String
+        Return Node.ToString().Split("("c, "<"c)(0).Trim()
+    End Function
+
+    ''' <summary>Adds a code element for a type or attribute that a class names; its Name is the simple name.</summary>
+    Private Sub AddReference(ByVal Kind As vsCMElement, ByVal Node As SyntaxNode, ByVal Target As VsCollection)
+        Dim Written As String = WrittenName(Node)
+        Dim Dot As Integer = Written.LastIndexOf("."c)
+        Target.Items.Add(New VsCodeElement(Kind, Written.Substring(Dot + 1), If(Dot < 0, "", Written.Substring(0, Dot)), Node, mItem))
+    End Sub
+
+    ''' <summary>The names of the interfaces that the project's C# files declare.</summary>
+    Private Function ProjectInterfaces() As HashSet(Of String)
+        Dim Project As VsProject = mItem.ContainingProject
+        If Project.InterfaceNames Is Nothing Then
+            Project.InterfaceNames = New HashSet(Of String)(Project.SourceFiles.SelectMany(Function(F) CS.CSharpSyntaxTree.ParseText(File.ReadAllText(F)).GetRoot().DescendantNodes().OfType(Of CSS.InterfaceDeclarationSyntax)()).Select(Function(I) I.Identifier.ValueText))
+        End If
+        Return Project.InterfaceNames
+    End Function
+
     ''' <summary>The type of an As clause, "As New T(...)" giving T.</summary>
     Private Shared Function VbType(ByVal AsClause As VBS.AsClauseSyntax) As String
         Dim TypeText As String = AsClause.ToString().Trim().Substring(2).Trim()
@@ -293,6 +335,17 @@ Public Class VsFileCodeModel
                 Dim Block = CType(Node, CSS.TypeDeclarationSyntax)
                 Dim Kind As vsCMElement = If(TypeOf Node Is CSS.StructDeclarationSyntax, vsCMElement.vsCMElementStruct, If(TypeOf Node Is CSS.InterfaceDeclarationSyntax, vsCMElement.vsCMElementInterface, vsCMElement.vsCMElementClass))
                 Element = NewElement(Kind, Block.Identifier.ValueText, Container, Node, Target, Block.Modifiers, ContainerKind)
+                ' The first entry of the base list that names no interface of the project is the base.
+                For Each BaseType As CSS.BaseTypeSyntax In If(Block.BaseList Is Nothing, Nothing, Block.BaseList.Types)
+                    If ProjectInterfaces().Contains(WrittenName(BaseType.Type).Split("."c).Last()) Then
+                        AddReference(vsCMElement.vsCMElementInterface, BaseType.Type, Element.ImplementedInterfaces)
+                    ElseIf Element.Bases.Count = 0 Then
+                        AddReference(vsCMElement.vsCMElementClass, BaseType.Type, Element.Bases)
+                    End If
+                Next
+                For Each Attribute As CSS.AttributeSyntax In Block.AttributeLists.SelectMany(Function(L) L.Attributes)
+                    AddReference(vsCMElement.vsCMElementAttribute, Attribute.Name, Element.Attributes)
+                Next
                 AddMembers(Block.Members, Element.FullName, Element.Members, Element.Kind)
             Case TypeOf Node Is CSS.EnumDeclarationSyntax
                 Dim Block = CType(Node, CSS.EnumDeclarationSyntax)

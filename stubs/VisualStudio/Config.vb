@@ -18,6 +18,7 @@ Public Class VsConfiguration
         For Each Prop As XElement In Group.Elements()
             Properties.Add(Prop.Name.LocalName, Prop.Value)
         Next
+        If Properties.Value("DefineConstants") Is Nothing Then Properties.Add("DefineConstants", "")
         Dim OutputPath As String = Properties.Value("OutputPath")
         Dim AssemblyName As String = Project.PropertyValue("AssemblyName")
         If AssemblyName = "" Then AssemblyName = Path.GetFileNameWithoutExtension(Project.FullName.Replace("\"c, "/"c))

@@ -56,6 +56,9 @@ Public Class VsProject
     Public ReadOnly ConfigurationManager As New VsConfigurationManager()
     Public ReadOnly Dir As String
     Public ReadOnly Xml As XDocument
+    ''' <summary>The Compile items' files; the names of the interfaces they declare, read once by the code model.</summary>
+    Public ReadOnly SourceFiles As New List(Of String)
+    Public InterfaceNames As HashSet(Of String)
 
     ''' <summary>Values Visual Studio reports as the number of their enum.</summary>
     Private Shared ReadOnly EnumValues As New Dictionary(Of String, String()) From {
@@ -125,23 +128,22 @@ Public Class VsProject
     ''' DependentUpon; then an App_WebReferences folder from the disk.
     ''' </summary>
     Private Sub SetItems()
-        Dim Files As New List(Of String)
         Dim SourceExt As String = If(FullName.EndsWith(".csproj", StringComparison.OrdinalIgnoreCase), "*.cs", "*.vb")
         If Xml.Root.Attribute("Sdk") IsNot Nothing Then
             For Each SourceFile As String In Directory.GetFiles(Dir, SourceExt, SearchOption.AllDirectories)
                 Dim Rel As String = SourceFile.Substring(Dir.Length + 1)
-                If Not (Rel.StartsWith("bin/") OrElse Rel.StartsWith("obj/")) Then Files.Add(SourceFile)
+                If Not (Rel.StartsWith("bin/") OrElse Rel.StartsWith("obj/")) Then SourceFiles.Add(SourceFile)
             Next
         Else
             For Each Compile As XElement In Elements("Compile")
-                Files.Add(Native(Dir, CStr(Compile.Attribute("Include"))))
+                SourceFiles.Add(Native(Dir, CStr(Compile.Attribute("Include"))))
             Next
         End If
         Dim ByPath As New Dictionary(Of String, VsProjectItem)(StringComparer.OrdinalIgnoreCase)
-        For Each SourceFile As String In Files
+        For Each SourceFile As String In SourceFiles
             ByPath(SourceFile) = New VsProjectItem(Me, SourceFile)
         Next
-        For Each SourceFile As String In Files
+        For Each SourceFile As String In SourceFiles
             Dim Upon As String = ItemMetadata(SourceFile, "DependentUpon")
             If Upon = "" AndAlso SourceFile.EndsWith(".Designer" & Path.GetExtension(SourceFile), StringComparison.OrdinalIgnoreCase) Then
                 Upon = Path.GetFileName(SourceFile.Substring(0, SourceFile.Length - 9 - Path.GetExtension(SourceFile).Length) & Path.GetExtension(SourceFile))

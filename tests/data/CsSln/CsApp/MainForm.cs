@@ -2,11 +2,15 @@ using System.Windows.Forms;
 
 namespace CsApp
 {
-    public partial class MainForm : Form
+    public partial class MainForm : Form, Program.IRunner
     {
         public MainForm()
         {
             InitializeComponent();
+        }
+
+        public void Run()
+        {
         }
     }
 }
