@@ -305,15 +305,16 @@ Module PSTRING
         IndexLPosi = -1
 
         While (1)
-            ' The next search starts two past the last IndexL, just beyond the kept pair.
+            ' The next search starts two past the last IndexL, just beyond a kept pair of
+            ' one-character markers.
             IndexLPosi = InStr(IndexLPosi + 2, TargetStr, IndexL)
-            IndexRPosi = InStr(IndexLPosi + 1, TargetStr, IndexR)
+            IndexRPosi = InStr(IndexLPosi + Len(IndexL), TargetStr, IndexR)
 
             If ((IndexLPosi = 0) Or (IndexRPosi = 0)) Then
                 pStrBtNull = TargetStr
                 Exit Function
             Else
-                TargetStr = Left(TargetStr, IndexLPosi) & Right(TargetStr, Len(TargetStr) - IndexRPosi + 1)
+                TargetStr = Left(TargetStr, IndexLPosi + Len(IndexL) - 1) & Right(TargetStr, Len(TargetStr) - IndexRPosi + 1)
             End If
         End While
 

@@ -36,8 +36,9 @@ Module PropToText
         Dim A As String
         Dim nProperty As EnvDTE.Property
         For Each nProperty In nProperties
-            If nProperty.Value IsNot Nothing Then
-                A = nProperty.Value.ToString
+            A = Nothing
+            A = nProperty.Value.ToString
+            If A IsNot Nothing Then
                 A = SetIndexToValue(FX_PFX & nProperty.Name, A)
                 s = s & SetNonLineData(FX_PFX & nProperty.Name, A)
             End If

@@ -66,8 +66,8 @@ Friend Class SelProj
 			End If
 		Next 
 		' With nothing selected the dialog stays open, although the check flags have already been
-		' overwritten.
-		If SelFlg = True Then Me.Close()
+		' overwritten; closing it then from its title bar is a cancel.
+		If SelFlg = True Then Me.Close() Else mSelProjReturn = IDCANCEL
 	End Sub
 	
 	Private Sub SelProj_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
@@ -79,6 +79,8 @@ Friend Class SelProj
 		Dim i As Short
 		
 		mProjectFileCount = ProjectFileCount
+		' Closing the dialog from its title bar, with neither OK nor Cancel, is a cancel.
+		mSelProjReturn = IDCANCEL
 		' Slot 0 is unused; the arrays are indexed 1 to the count.
 		ReDim mProjectFileList(mProjectFileCount + 1)
 		ReDim mProjectFileCheck(mProjectFileCount + 1)

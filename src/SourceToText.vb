@@ -748,9 +748,10 @@ Exit_SourceToTextMain:
             For no As Integer = 1 To SourceData.ClassData(nClass).EndLine - SourceData.ClassData(nClass).StartLine
                 buf = EP.GetText(CType(EP.LineLength, Object))
                 buf = GetExecLine(buf, True)
-                ' For C#, the first line holding both " class " and ":" supplies the base list,
-                ' cut at "{". VB uses the first line holding "Inherits ".
-                If (Not gLangVB) And (pIndex(buf, " class ") <> 0) And (pIndex(buf, ":") <> 0) Then
+                ' For C#, the first line holding both "class " (at its start or after a space)
+                ' and ":" supplies the base list, cut at "{". VB uses the first line holding
+                ' "Inherits ".
+                If (Not gLangVB) And (pIndex(" " & buf, " class ") <> 0) And (pIndex(buf, ":") <> 0) Then
                     SourceData.ClassData(nClass).InheritsStr = Trim(pStrICpy(pStrIrCpy(buf, ":"), "{"))
                     Exit For
                 End If

@@ -1,7 +1,23 @@
 ''' <summary>One export of the VB test solution, shared by the tests of its outputs.</summary>
 Public Class VbExport
     Public ReadOnly Host As New AddInHost()
-    Public ReadOnly Result As Integer = Host.Run("VbSln/VbSln.sln", AddInHost.VB_COMMAND)
+    Public ReadOnly Result As Integer = Host.Run("VbSln/VbSln.sln", AddInHost.VB_COMMAND,
+        Sub(Dte) Dte.Solution.Projects.Items.Cast(Of DevEnv.VsProject)().First(Function(P) P.Name = "VbApp").Properties.Items.Add(New UnreadableProperty("StartupObject")))
+End Class
+
+''' <summary>A project property whose value raises on read, as some of Visual Studio's do.</summary>
+Public Class UnreadableProperty
+    Inherits DevEnv.VsProperty
+
+    Public Sub New(ByVal PropName As String)
+        MyBase.New(PropName, Nothing)
+    End Sub
+
+    Public Shadows ReadOnly Property Value As Object
+        Get
+            Throw New NotImplementedException()
+        End Get
+    End Property
 End Class
 
 ''' <summary>One export of the C# test solution, with the debug report.</summary>
@@ -46,6 +62,7 @@ Public Class VbExportTests
         Assert.NotNull(Host.Output("VbApp", "VbApp_Doc.BNF"))
         Assert.Contains("出力の種類" & vbTab & "Windows アプリケーション", Host.Output("VbApp", "VbApp.VNF"))
         Assert.Contains("Option Strict" & vbTab & "Off", Host.Output("VbApp", "VbApp.VNF"))
+        Assert.DoesNotContain("スタートアップ オブジェクト", Host.Output("VbApp", "VbApp.VNF"))
         Assert.NotNull(Host.Output("VbLib", "Shapes,Shapes.vb.LNF"))
         Assert.NotNull(Host.Output("VbApp", "Form1,Form1.vb.FRM"))
         Assert.Equal(Path.Combine(Host.OutDir, "VbSln.VBG"), Host.GetKey(113, "ADDIN2HOTDOC").Replace("\", "/"))
@@ -128,6 +145,7 @@ Public Class CsExportTests
         Assert.EndsWith("CsApp/CsApp.VBP", Host.GetKey(114, "ADDIN2HOTDOC_CS").Replace("\", "/"))
         Assert.Equal("1", Host.GetKey(114, "VBFILETYPE"))
         Assert.StartsWith("■Program" & vbTab & "Public" & vbTab & "Program.cs", Host.Output("CsApp", "Program,Program.cs.LNF"))
+        Assert.StartsWith("■Runner" & vbTab & "Project" & vbTab & "MainForm.cs" & vbTab & "Program.IRunner" & vbTab, Host.Output("CsApp", "MainForm,MainForm.cs.LNF"))
         Assert.Contains("Click" & vbTab & "new System.EventHandler(this.btnGo_Click)", Host.OutputLines("CsApp", "MainForm,MainForm.Designer.cs.FNF"))
     End Sub
 

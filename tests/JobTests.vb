@@ -31,6 +31,15 @@ Public Class JobTests
         Assert.Equal({"Project=VbApp\VbApp.VBP"}, File.ReadAllLines(Path.Combine(Host.OutDir, "VbSln.VBG")))
         Assert.False(Directory.Exists(Path.Combine(Host.OutDir, "VbLib")))
 
+        ' Closed from its title bar after an earlier OK: a cancel.
+        Dim Closed As New AddInHost()
+        Closed.SetExecStat(20)
+        Closed.OnForm = Sub(Dialog As Form)
+                            If TypeOf Dialog Is SelProj Then Dialog.Close()
+                        End Sub
+        Closed.Run("VbSln/VbSln.sln", AddInHost.VB_COMMAND)
+        Assert.Empty(Directory.GetFileSystemEntries(Closed.OutDir))
+
         Dim Cancelled As New AddInHost()
         Cancelled.SetExecStat(20)
         Cancelled.OnForm = Sub(Dialog As Form)

@@ -31,6 +31,7 @@ Public Class RuleTests
         Assert.Equal("b = c", pStrIrCpy("a = b = c", "= "))
         Assert.Equal("v", pStrBtStr("k=[v]w", "[", "]"))
         Assert.Equal("no marks", pStrBtStr("no marks", "[", "]"))
+        Assert.Equal("a/**/b/**/", pStrBtNull("a/*x*/b/*/y*/", "/*", "*/"))
         Assert.Equal("ab  c", pExpand("ab" & vbTab & "c", 4))
         Assert.Equal("    x", pExpand(vbTab & "x", 4))
     End Sub
