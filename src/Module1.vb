@@ -325,11 +325,11 @@ Module Module1
 
             Dim nCurrFName As String
             ' Projects with the same file name, compared case-insensitively, keep only the first
-            ' selection; later duplicates are cleared.
+            ' selected one; later duplicates are cleared.
             For i = 1 To iCNT
                 nCurrFName = UCase(iProjFName(i))
                 For ii = i + 1 To iCNT
-                    If nCurrFName = UCase(iProjFName(ii)) Then
+                    If nCurrFName = UCase(iProjFName(ii)) And mSelectVBC(i) <> "" Then
                         mSelectVBC(ii) = ""
                     End If
                 Next
@@ -559,9 +559,9 @@ Module Module1
                         Call iWriteHdIniFile("DISPLAY_MODEL", mDisplayModel)
                         ' The value adds 0 or 2 for Windows Forms and 1 for a VBDPROJ or CSDPROJ
                         ' project. For example, no Windows Form seen yet in a VBDPROJ gives 2 + 1
-                        ' = 3, and a Windows Form in a VBPROJ gives 0. mVBDPrj is -1 or 0, and any
-                        ' nonzero value counts as 1.
-                        Call iWriteHdIniFile("WINFORM", IIf(iSaveStat, 0, 2) + IIf(mVBDPrj, 1, 0))
+                        ' = 3, and a Windows Form in a VBPROJ gives 0. IsTargerDPrj gives -1 or 0,
+                        ' and any nonzero value counts as 1.
+                        Call iWriteHdIniFile("WINFORM", IIf(iSaveStat, 0, 2) + IIf(IsTargerDPrj(nProjectIndex(mtProject(iProjNum))), 1, 0))
                         Call iWriteHdIniFile("VSMINORVER", "2")
 
                         ' The status value 4 is written after the screenshot parameters it goes
@@ -579,11 +579,12 @@ SKIP_EXECVIEWDESIGN:
 
                     Call PrintProjLine(iVbpNum, iCVMDFLG, iClassName, mtSourceFiles(ii).Name, mtSourceFiles(ii).Document.FullName) 'フ ォ ー ム の 場 合 は FRM 行 　そ の 他 は BAS 行
 
-                    If mACts Then
+' A skipped file's document is closed too when it was opened here.
+NEXT_SOURCEFILE:
+                    If mACts AndAlso mtSourceFiles(ii).Document IsNot Nothing Then
                         Call mtSourceFiles(ii).Document.Close(vsSaveChanges.vsSaveChangesNo)
                     End If
 
-NEXT_SOURCEFILE:
                     mtSourceFiles(ii) = Nothing
                 Next
 

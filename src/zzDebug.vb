@@ -15,7 +15,9 @@ Partial Module zzDebug
         Dim objReturn As String
 
         ' This shows one message box per project. Only properties whose value text is not
-        ' empty are listed, as name, value and type separated by tabs.
+        ' empty are listed, as name, value and type separated by tabs; a property whose value is
+        ' Nothing or can't be read is left out.
+        On Error Resume Next
         For Each proj As EnvDTE.Project In DTE.Solution.Projects
             props = proj.Properties
 
@@ -89,7 +91,9 @@ Partial Module zzDebug
         For k As Integer = 1 To 30
             Dim i As String = k
             Dim t As String = ggs.VariableNames(k) & " : " & ggs(ggs.VariableNames(k))
-            Call PutLog(i, t)
+            ' An index whose lookup failed is not logged.
+            If Err.Number = 0 Then Call PutLog(i, t)
+            Err.Clear()
             ' i holds the same number as k, so assigning it back leaves the loop count
             ' unchanged.
             k = i
@@ -137,7 +141,8 @@ Partial Module zzDebug
         For i As Integer = 1 To 30
             Dim s1 As String = i
             Dim s2 As String = Globals.VariableNames(i) & " ■ " & Globals(Globals.VariableNames(i))
-            Call PutLog(s1, s2)
+            If Err.Number = 0 Then Call PutLog(s1, s2)
+            Err.Clear()
             i = s1
         Next
 
@@ -168,7 +173,7 @@ Partial Module zzDebug
         Next
 
         For Each bi In nCodeClass.ExtenderNames
-            Call PutLog(nCodeClass.FullName & " : " & bi.name, "要素5")
+            Call PutLog(nCodeClass.FullName & " : " & bi, "要素5")
         Next
 
         For Each CE In nCodeClass.Attributes
