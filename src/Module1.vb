@@ -108,7 +108,7 @@ Module Module1
 
         mDisplayModel = applicationObject.DisplayMode         '環 境 初 期 値 の 設 定
 
-        If mCheckExecStat(20) = 0 Then applicationObject.MainWindow.WindowState = vsWindowState.vsWindowStateMaximize
+        If mCheckExecStat(X_DARK) = 0 Then applicationObject.MainWindow.WindowState = vsWindowState.vsWindowStateMaximize
         Call aExecInfoShow(True) '　ア ド イ ン 実 行 中 　表 示
         Call ssleep(CShort(6))   'Mrを 消 す た め の 時 間 待 ち
 
@@ -518,7 +518,7 @@ Module Module1
                     End If
 
                     If Not iCVMDFLG Then Call aExecInfoShow(True) '　ア ド イ ン 実 行 中 　表 示
-                    If mCheckExecStat(22) Then
+                    If mCheckExecStat(X_ADDINPUTTEST) Then
                         Dim iPropText As String = ""
                         zzDebug.zPrintProperty(mtSourceFiles(ii).Properties, iPropText)
                         zzDebug.PutLog("●", iPropText)
@@ -549,7 +549,7 @@ Module Module1
                             iWindow.Close(vsSaveChanges.vsSaveChangesNo)
                             Call sDoEvents()
                         End If
-                        If mDisplayModel = 1 Then
+                        If mDisplayModel = vsDisplay.vsDisplayMDI Then
                             applicationObject.ActiveWindow.WindowState = vsWindowState.vsWindowStateMaximize
                             Call sDoEvents()
                         End If
@@ -855,11 +855,11 @@ NEXT_SOURCEFILE:
     End Sub
     Private mExecInfoShow As Boolean
     ''' <summary>
-    ''' mExecInfoShow prevents showing or closing the window twice. When mCheckExecStat(20) is
+    ''' mExecInfoShow prevents showing or closing the window twice. When mCheckExecStat(X_DARK) is
     ''' nonzero, no window is used and only the wait runs.
     ''' </summary>
     Private Sub aExecInfoShow(ByRef ShowStat As Boolean)
-        If mCheckExecStat(20) Then
+        If mCheckExecStat(X_DARK) Then
             Call ssleep(gVbIniDataSleepTime)
             Exit Sub
         End If

@@ -124,7 +124,7 @@ Module PropToText
             Return Nothing
         End If
         fno = FreeFile()
-        If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", fno) <> 0 Then Return Nothing
+        If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", fno) <> NORMAL_CODE Then Return Nothing
         For Each WRPItem2 In WRPItem1.ProjectItems
             ' Columns two to four differ by project type, so readers of WebRefer.txt must know
             ' which layout was written.

@@ -99,10 +99,9 @@ Friend Class SelProj
 		Next 
 		lstProject.SelectedIndex = 0
 		
-		' -1 makes the window topmost; flags 3 keep its position and size.
-		Call SetWindowPos(DefInstance.Handle.ToInt32, -1, 0, 0, 0, 0, 3)
+		Call SetWindowPos(DefInstance.Handle.ToInt32, HWND_TOPMOST, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
 		
-		If mCheckExecStat(21) = 0 Then
+		If mCheckExecStat(X_SELECTION) = 0 Then
 			DefInstance.ShowDialog()
 		Else 
 			mSelProjReturn = IDOK

@@ -330,7 +330,7 @@ Exit_SourceToTextMain:
         Dim nCodeType As EnvDTE.CodeType
 
         For Each nCodeElement In nCodeElements
-            If mCheckExecStat(22) Then
+            If mCheckExecStat(X_ADDINPUTTEST) Then
                 If nCodeElement.Kind = EnvDTE.vsCMElement.vsCMElementClass Then DebugPrintClass(CType(nCodeElement, EnvDTE.CodeClass))
             End If
             If nCodeElement.Kind = EnvDTE.vsCMElement.vsCMElementStruct Or _
@@ -388,7 +388,7 @@ Exit_SourceToTextMain:
         Dim lCount As Integer = SourceData.lCount       'class数
         Dim tCount As Integer = SourceData.tCount       'Eventステートメント数
 
-        If mCheckExecStat(27) = 0 Then On Error Resume Next
+        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error Resume Next
 
         If Member.Kind = EnvDTE.vsCMElement.vsCMElementVariable And cCount < ARR_MAX Then   'ステートメント部分
             Dim nCodeVariable As EnvDTE.CodeVariable
@@ -639,7 +639,7 @@ Exit_SourceToTextMain:
         SourceData.lCount = lCount
         SourceData.tCount = tCount
         '
-        If mCheckExecStat(27) = 0 Then On Error GoTo 0
+        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error GoTo 0
         '
     End Sub
     '
@@ -672,12 +672,12 @@ Exit_SourceToTextMain:
                 .Name = nCodeElement.Name
                 If gPutXml Then
                     If gLangVB Then
-                        If mCheckExecStat(27) = 0 Then On Error Resume Next
+                        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error Resume Next
                         .ExtenderCATID = nCodeElement.ExtenderCATID
                         .FullName = nCodeElement.FullName
                         .XStartLine = nCodeElement.StartPoint.Line
                         .XEndLine = nCodeElement.EndPoint.Line
-                        If mCheckExecStat(27) = 0 Then On Error GoTo 0
+                        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error GoTo 0
                     End If
                 End If
                 ' In XML mode for VB, XStartLine and XEndLine are set for every member. StartLine
@@ -695,9 +695,10 @@ Exit_SourceToTextMain:
     End Function
     '
     Private Sub SetSourceFuncData(ByRef FuncData As FUNCINFO, ByVal nCodeElement As EnvDTE.CodeElement)
-        ' Late binding reads members that not every element kind has. With mCheckExecStat(27) = 0
-        ' a missing member only leaves its field empty; otherwise the error reaches the caller.
-        If mCheckExecStat(27) = 0 Then On Error Resume Next
+        ' Late binding reads members that not every element kind has. With
+        ' mCheckExecStat(X_ADDINSETSRCERR) = 0 a missing member only leaves its field empty;
+        ' otherwise the error reaches the caller.
+        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error Resume Next
         FuncData.IsOverloaded = CObj(nCodeElement).IsOverloaded.ToString
         FuncData.IsShared = CObj(nCodeElement).IsShared.ToString
         FuncData.IsCodeType = nCodeElement.IsCodeType.ToString
@@ -706,7 +707,7 @@ Exit_SourceToTextMain:
         FuncData.AsFullName = CObj(nCodeElement).Type.AsFullName
         FuncData.ExtenderCATID = nCodeElement.ExtenderCATID
         FuncData.InfoLocation = nCodeElement.InfoLocation.ToString
-        If mCheckExecStat(27) = 0 Then On Error GoTo 0
+        If mCheckExecStat(X_ADDINSETSRCERR) = 0 Then On Error GoTo 0
     End Sub
     '
     Private Function SetSourceParameters(ByVal nParameters As EnvDTE.CodeElements, ByRef Args() As ARGSINFO) As Integer

@@ -310,10 +310,10 @@ Partial Module zzDebug
         FileOpen(FileNum, FileName, OpenMode.Append)
 
         If Err.Number Then
-            sOpenAppend = -1
+            sOpenAppend = ERR_CODE
 
         Else
-            sOpenAppend = 0
+            sOpenAppend = NORMAL_CODE
         End If
 
     End Function
