@@ -67,7 +67,6 @@ Module Module1
     ''' </summary>
     Public Function aPutVbpDataInit(ByVal applicationObject As EnvDTE.DTE) As Boolean
         Dim i As Integer
-        Dim iRet As Boolean
         Dim nVBVERSION(12) As String
         Dim vdTyp As Window
 
@@ -110,7 +109,7 @@ Module Module1
 
         If mCheckExecStat(X_DARK) = 0 Then applicationObject.MainWindow.WindowState = vsWindowState.vsWindowStateMaximize
         Call aExecInfoShow(True) '　ア ド イ ン 実 行 中 　表 示
-        Call ssleep(CShort(6))   'Mrを 消 す た め の 時 間 待 ち
+        Call ssleep(6)   'Mrを 消 す た め の 時 間 待 ち
 
         ' Matching tool windows are closed before the export and kept in vDtoCldwIdx, up to 128 of
         ' them, so they can be activated again afterwards.
@@ -268,13 +267,12 @@ Module Module1
     '///ソ リ ュ ー シ ョ ン(対 象 ＊．S L N フ ァ イ ル 選 択)―――――――――――――――――――
     Private Function aSelectVbp(ByVal applicationObject As EnvDTE.DTE) As Boolean
         Dim i, ii As Short
-        Dim iFCnt As Short
         Dim iTargetFile(MAX_VBPCOUNT) As String
         Dim iProjFName(MAX_VBPCOUNT) As String
         Dim iCNT As Short
         mGroupFileName = ""
 
-        iCNT = CShort(applicationObject.Solution.Count)
+        iCNT = applicationObject.Solution.Count
         If iCNT = 0 Then
             Call ePutExBoxOK("E_NOTTARGETVBP", "", "")
             Return (False)
@@ -394,15 +392,10 @@ Module Module1
         Dim iSaveStat As Boolean
         Dim iCVMDFLG As Boolean
         Dim iWinForm As Boolean
-        Dim iIsWebDPrj As Boolean = False
         Dim iWebForm As Integer = 0
 
         Dim i_BNF As Short
-        Dim iProjTyp As String '
-        Dim vTabKind As Window
 
-        '【ソ ー ス コ メ ン ト 名 称 】(ク ラ ス 名 ［ク ラ ス の タ イ プ］)すべて大文字判断
-        Dim iSourceName As String '出 力 フ ァ イ ル 名
         Dim WebPaths(2048) As String
 
 
@@ -567,7 +560,7 @@ Module Module1
                         ' The status value 4 is written after the screenshot parameters it goes
                         ' with, and the wait follows at once.
                         Call iWriteHdIniFile(ADDINEXECSTAT, 4)
-                        Call aWaitAddIn2HotDoc(CShort(1), CShort(1), 1)  '　待 つ
+                        Call aWaitAddIn2HotDoc(1, 1, 1)  '　待 つ
                         '*******************
                         '　コ マ ン ド の 実 行 終 了 　 一 連 の ま と め
                         PrintLine(i_BNF, iWINFile)

@@ -747,7 +747,7 @@ Exit_SourceToTextMain:
             ' Blank lines advance without checking the limit. A non-blank line at iteration 10 or
             ' later ends the scan, so a base type declared further down is not found.
             For no As Integer = 1 To SourceData.ClassData(nClass).EndLine - SourceData.ClassData(nClass).StartLine
-                buf = EP.GetText(CType(EP.LineLength, Object))
+                buf = EP.GetText(EP.LineLength)
                 buf = GetExecLine(buf, True)
                 ' For C#, the first line holding both "class " (at its start or after a space)
                 ' and ":" supplies the base list, cut at "{". VB uses the first line holding
@@ -787,7 +787,7 @@ Exit_SourceToTextMain:
         Dim SEPData() As String
         ReDim SEPData(1024)
         IFCount = 0
-        Dim FileNum As Short = CShort(FreeFile())
+        Dim FileNum As Short = FreeFile()
         'Class/Module情報ファイル
         If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & Index, FileNum) Then Exit Sub
         Dim nClassData As Integer = SourceData.lCount
@@ -856,7 +856,7 @@ cont_PrintClassInfo:
         Dim CtlVarbs(1024) As String
         Dim CtlTypes(1024) As String
         Dim CtlVarbsCnt As Integer
-        Dim FileNum As Short = CShort(FreeFile())
+        Dim FileNum As Short = FreeFile()
 
         If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & ".FNF", FileNum) Then Exit Sub
         'コントロールの定義情報取得
@@ -920,7 +920,7 @@ cont_PrintClassInfo:
                     InitSubEnd = .EndLine
 
                     For lineNo As Integer = 1 To InitSubEnd - InitSubStart
-                        NowLine = EP.GetText(CType(EP.LineLength, Object))
+                        NowLine = EP.GetText(EP.LineLength)
 
                         NowLine = GetExecLine(NowLine, True)
                         '20160501 Form_MAXRESIZE等されるため。
@@ -1007,7 +1007,7 @@ cont_PrintClassInfo:
         Dim buf As String
         Dim Xemt_d As String
 
-        Dim FileNum As Short = CShort(FreeFile())
+        Dim FileNum As Short = FreeFile()
         If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & CStr(IIf(FormType, "FRM", "BAS")), FileNum) Then
             ePutExBoxOK("E_TMPFILEOPEN", mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & CStr(IIf(FormType, "FRM", "BAS")), CStr(Err.Number))
             PrintSource = False
@@ -1027,7 +1027,7 @@ cont_PrintClassInfo:
         For LineNo = 1 To lcnt
             Dim nSrcData As String = ""
             Dim CodeComment As String = ""
-            buf = EP.GetText(CType(EP.LineLength, Object))
+            buf = EP.GetText(EP.LineLength)
 
             Dim devdata1 As String = SetAttData(LineNo, SourceData, nSrcData, CodeComment, True)        '2011 Webclass 20110927Up
             If Not IsProgHotCat() Then

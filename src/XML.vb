@@ -222,15 +222,12 @@ Friend Module XML
         End If
         PrintXMLProperties(ProjectItemEmt, nProperties, "ProjectItemProperties")
         CodeElementEmt = mkElement(ProjectItemEmt, "CodeElement")
-        Dim CodeWindowEmt As XmlElement
-        ' Both names refer to the same element, so every section below is a child of CodeElement.
-        CodeWindowEmt = CodeElementEmt
 
         'Namespace
         Dim i As Integer
         Dim nameSpaceEmt As XmlElement
         Dim cenmt As XmlElement
-        cenmt = mkElement(CodeWindowEmt, "CodeNamespaces")
+        cenmt = mkElement(CodeElementEmt, "CodeNamespaces")
         ' The SourceData arrays are read from index 1 up to their count. Index 0 is never written.
         For i = 1 To SourceData.nCount
             nameSpaceEmt = mkElementAtt(cenmt, "CodeNamespace", SN_NAME, SourceData.NamespaceData(i).Name)
@@ -257,7 +254,7 @@ Friend Module XML
         'Class
         Dim classEmt As XmlElement
         Dim cclasEmt As XmlElement
-        cclasEmt = mkElement(CodeWindowEmt, "CodeClasses")
+        cclasEmt = mkElement(CodeElementEmt, "CodeClasses")
         For i = 1 To SourceData.lCount
             classEmt = mkElementAtt(cclasEmt, "CodeClass", SN_NAME, SourceData.ClassData(i).Name)
             mkElement(classEmt, "Access", SourceData.ClassData(i).Access)
@@ -283,7 +280,7 @@ Friend Module XML
         ' Print CodeVariables
         Dim cvEmt As XmlElement
         Dim ccvarEmt As XmlElement
-        ccvarEmt = mkElement(CodeWindowEmt, "CodeVariables")
+        ccvarEmt = mkElement(CodeElementEmt, "CodeVariables")
         For i = 1 To SourceData.cCount
             cvEmt = mkElementAtt(ccvarEmt, "CodeVariable", SN_NAME, SourceData.CnstVarbData(i).Name)
             mkElement(cvEmt, "Access", SourceData.CnstVarbData(i).Access)

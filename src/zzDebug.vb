@@ -94,9 +94,6 @@ Partial Module zzDebug
             ' An index whose lookup failed is not logged.
             If Err.Number = 0 Then Call PutLog(i, t)
             Err.Clear()
-            ' i holds the same number as k, so assigning it back leaves the loop count
-            ' unchanged.
-            k = i
         Next
         Exit Sub
     End Sub
@@ -143,7 +140,6 @@ Partial Module zzDebug
             Dim s2 As String = Globals.VariableNames(i) & " ■ " & Globals(Globals.VariableNames(i))
             If Err.Number = 0 Then Call PutLog(s1, s2)
             Err.Clear()
-            i = s1
         Next
 
     End Sub
@@ -290,7 +286,7 @@ Partial Module zzDebug
     ''' Each line is written as " [str1][str2]".
     ''' </summary>
     Public Sub PutLog(ByRef str1 As String, ByRef str2 As String)
-        Dim FileNum As Short = CShort(FreeFile())
+        Dim FileNum As Short = FreeFile()
         ' A non-zero result means the append open failed. An error box is shown and nothing is
         ' written.
         If sOpenAppend(mLogFile, FileNum) Then
