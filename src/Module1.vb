@@ -68,7 +68,7 @@ Module Module1
     Public Function aPutVbpDataInit(ByVal applicationObject As EnvDTE.DTE) As Boolean
         Dim i As Integer
         Dim nVBVERSION(12) As String
-        Dim vdTyp As Window
+        Dim vToolWindow As Window
 
         gLayOutStat = Val(iGetHdIniFile("ADDINLAYOUTSTAT"))
         gFormDesigner = Val(iGetHdIniFile("FORMDESIGNER"))
@@ -102,7 +102,7 @@ Module Module1
 
         SetFuncCommentInit()
 
-        Dim vDtoCldwIdx(128) As Window
+        Dim vClosedWindow(128) As Window
         Dim vWinIdx As Integer
 
         mDisplayModel = applicationObject.DisplayMode         '環 境 初 期 値 の 設 定
@@ -111,15 +111,15 @@ Module Module1
         Call aExecInfoShow(True) '　ア ド イ ン 実 行 中 　表 示
         Call ssleep(6)   'Mrを 消 す た め の 時 間 待 ち
 
-        ' Matching tool windows are closed before the export and kept in vDtoCldwIdx, up to 128 of
+        ' Matching tool windows are closed before the export and kept in vClosedWindow, up to 128 of
         ' them, so they can be activated again afterwards.
         If gLayOutStat Then
             For i = 1 To UBound(gCloseWinCaption)
                 If gCloseWinCaption(i) = "" Then Exit For
-                If aCheckWindowVisible(applicationObject.Windows, vdTyp, gCloseWinCaption(i)) Then
+                If aCheckWindowVisible(applicationObject.Windows, vToolWindow, gCloseWinCaption(i)) Then
                     vWinIdx = vWinIdx + 1
-                    vDtoCldwIdx(vWinIdx) = vdTyp
-                    vdTyp.Close(vsSaveChanges.vsSaveChangesNo)
+                    vClosedWindow(vWinIdx) = vToolWindow
+                    vToolWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 End If
             Next
         End If
@@ -129,7 +129,7 @@ Module Module1
         aPutVbpDataInit = aPutVbpData(applicationObject)
 
         For i = 1 To vWinIdx      'ア ク ト に さ せ て お く
-            vDtoCldwIdx(i).Activate()
+            vClosedWindow(i).Activate()
         Next
 
         Call aExecInfoShow(False) '　ア ド イ ン 実 行 中 　表 示 消 す
@@ -347,7 +347,7 @@ Module Module1
         For i = 1 To iCNT
             If mSelectVBC(i) <> "" Then
                 Dim iIndex As String = UCase(pStrFileNameIndex(iProjFName(i)))
-                Dim xxx As String
+                Dim iVbpBaseName As String
                 ' From version 10 on, names without a standard project index, such as web project
                 ' names, are kept whole; the others lose their index before ".VBP" is appended.
                 If miVSVersion >= 10 And _
@@ -355,14 +355,14 @@ Module Module1
                                 (iIndex <> "VBDPROJ") And _
                                 (iIndex <> "CSPROJ") And _
                                 (iIndex <> "CSDPROJ") Then
-                    xxx = iProjFName(i)
+                    iVbpBaseName = iProjFName(i)
                 Else
-                    xxx = pStrFileNameNonIndex(iProjFName(i))
+                    iVbpBaseName = pStrFileNameNonIndex(iProjFName(i))
                 End If
                 ' The folder part is the selection name, which aPutVbpData compares for equality
                 ' and uses as the project's temp folder name. The written path is therefore
                 ' relative to gTmpDirName, where the group file is also placed.
-                PrintLine(FileNum, S_PROJECT_EQ & mSelectVBC(i) & "\" & xxx & ".VBP")
+                PrintLine(FileNum, S_PROJECT_EQ & mSelectVBC(i) & "\" & iVbpBaseName & ".VBP")
             End If
         Next i
         FileClose(FileNum)

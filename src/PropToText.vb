@@ -8,10 +8,10 @@ Imports VSLangProj80
 Module PropToText
     Private Const FX_PFX = "PFX_"
     Private mValueArr(128) As String
-    Private Function ChkXamarin(ByVal sName As String, ByVal KeyWorf() As String) As Boolean
+    Private Function ChkXamarin(ByVal sName As String, ByVal KeyWord() As String) As Boolean
         Dim I As Integer
-        For I = 0 To KeyWorf.Length - 1
-            If pStrInbStr(sName, KeyWorf(I)) > 0 Then ChkXamarin = True : Exit Function
+        For I = 0 To KeyWord.Length - 1
+            If pStrInbStr(sName, KeyWord(I)) > 0 Then ChkXamarin = True : Exit Function
         Next
         Return False
     End Function
@@ -33,14 +33,14 @@ Module PropToText
     Private Sub SetPropertyData(ByVal nProperties As Properties, ByRef s As String)
         ' A property that throws on read is skipped and the rest are still written.
         On Error Resume Next
-        Dim A As String
+        Dim PropValue As String
         Dim nProperty As EnvDTE.Property
         For Each nProperty In nProperties
-            A = Nothing
-            A = nProperty.Value.ToString
-            If A IsNot Nothing Then
-                A = SetIndexToValue(FX_PFX & nProperty.Name, A)
-                s = s & SetNonLineData(FX_PFX & nProperty.Name, A)
+            PropValue = Nothing
+            PropValue = nProperty.Value.ToString
+            If PropValue IsNot Nothing Then
+                PropValue = SetIndexToValue(FX_PFX & nProperty.Name, PropValue)
+                s = s & SetNonLineData(FX_PFX & nProperty.Name, PropValue)
             End If
         Next
     End Sub
@@ -104,74 +104,74 @@ Module PropToText
     ''' otherwise the count of collected paths.
     ''' </summary>
     Public Function PutWebData(ByVal nProject As Project, ByVal WebClassFName() As String) As Object
-        Dim NN As Integer
+        Dim PathCount As Integer
         Dim s As String
         Dim vBehavior As String
         Dim p As VSProject
         Dim objItem As ProjectItem
-        Dim WRPItem1 As ProjectItem
-        Dim WRPItem2 As ProjectItem
+        Dim WebRefFolder As ProjectItem
+        Dim WebRefItem As ProjectItem
         Dim fno As Short
         If IsWebProject2005(nProject) Then
-            ' A project without App_WebReferences leaves WRPItem1 as Nothing instead of raising.
+            ' A project without App_WebReferences leaves WebRefFolder as Nothing instead of raising.
             On Error Resume Next
-            WRPItem1 = nProject.ProjectItems.Item("App_WebReferences")
+            WebRefFolder = nProject.ProjectItems.Item("App_WebReferences")
         Else
             p = nProject.Object
-            WRPItem1 = p.WebReferencesFolder
+            WebRefFolder = p.WebReferencesFolder
         End If
-        If WRPItem1 Is Nothing Then
+        If WebRefFolder Is Nothing Then
             Return Nothing
         End If
         fno = FreeFile()
         If sOpenOutput(mPrjTmpDirName & "WebRefer.txt", fno) <> NORMAL_CODE Then Return Nothing
-        For Each WRPItem2 In WRPItem1.ProjectItems
+        For Each WebRefItem In WebRefFolder.ProjectItems
             ' Columns two to four differ by project type, so readers of WebRefer.txt must know
             ' which layout was written.
             If IsWebProject2005(nProject) Then ''2005
                 s = C_VIN _
-                & GetProp(WRPItem2.Properties, "FileName") & vbTab _
-                & GetProp(WRPItem2.Properties, "MergeInProgress") & vbTab _
-                & GetProp(WRPItem2.Properties, "CodeLanguage") & vbTab _
-                & GetProp(WRPItem2.Properties, "RelativeURL") & vbTab _
-                & GetProp(WRPItem2.Properties, "URL") & vbTab _
-                & GetProp(WRPItem2.Properties, "FolderType") & vbTab _
-                & GetProp(WRPItem2.Properties, "FullPath")
+                & GetProp(WebRefItem.Properties, "FileName") & vbTab _
+                & GetProp(WebRefItem.Properties, "MergeInProgress") & vbTab _
+                & GetProp(WebRefItem.Properties, "CodeLanguage") & vbTab _
+                & GetProp(WebRefItem.Properties, "RelativeURL") & vbTab _
+                & GetProp(WebRefItem.Properties, "URL") & vbTab _
+                & GetProp(WebRefItem.Properties, "FolderType") & vbTab _
+                & GetProp(WebRefItem.Properties, "FullPath")
             Else
-                vBehavior = SetIndexToValue("PFX_UrlBehavior", GetProp(WRPItem2.Properties, "UrlBehavior"))
+                vBehavior = SetIndexToValue("PFX_UrlBehavior", GetProp(WebRefItem.Properties, "UrlBehavior"))
                 s = C_VIN _
-                & GetProp(WRPItem2.Properties, "FileName") & vbTab _
+                & GetProp(WebRefItem.Properties, "FileName") & vbTab _
                 & vBehavior & vbTab _
-                & GetProp(WRPItem2.Properties, "WebReference") & vbTab _
-                & GetProp(WRPItem2.Properties, "LocalPath") & vbTab _
-                & GetProp(WRPItem2.Properties, "URL") & vbTab _
-                & GetProp(WRPItem2.Properties, "DefaultNamespace") & vbTab _
-                & GetProp(WRPItem2.Properties, "FullPath")
+                & GetProp(WebRefItem.Properties, "WebReference") & vbTab _
+                & GetProp(WebRefItem.Properties, "LocalPath") & vbTab _
+                & GetProp(WebRefItem.Properties, "URL") & vbTab _
+                & GetProp(WebRefItem.Properties, "DefaultNamespace") & vbTab _
+                & GetProp(WebRefItem.Properties, "FullPath")
             End If
             PrintLine(fno, s)
 
-            For Each objItem In WRPItem2.ProjectItems
-                Dim FFF As String = GetProp(objItem.Properties, "FullPath")
-                Dim TTT As String = GetProp(objItem.Properties, "CustomToolOutput")
-                ' And evaluates all three operands, so CheckTargetFile is called even when TTT is
-                ' empty.
-                If FFF <> "" And TTT <> "" And CheckTargetFile(TTT) Then
+            For Each objItem In WebRefItem.ProjectItems
+                Dim FullPath As String = GetProp(objItem.Properties, "FullPath")
+                Dim ToolOutput As String = GetProp(objItem.Properties, "CustomToolOutput")
+                ' And evaluates all three operands, so CheckTargetFile is called even when
+                ' ToolOutput is empty.
+                If FullPath <> "" And ToolOutput <> "" And CheckTargetFile(ToolOutput) Then
                     ' Once WebClassFName is full, the inner loop ends at the next qualifying item,
                     ' so that item and the rest of this reference's files are not written; later
                     ' references still get their header line.
-                    If UBound(WebClassFName) = NN Then
+                    If UBound(WebClassFName) = PathCount Then
                         Exit For
                     End If
-                    NN = NN + 1
-                    ' Slot 0 is never filled: entries start at index 1, and NN ends as the count
-                    ' of paths stored.
-                    WebClassFName(NN) = pStrDirName(FFF) & "\" & TTT
+                    PathCount = PathCount + 1
+                    ' Slot 0 is never filled: entries start at index 1, and PathCount ends as the
+                    ' count of paths stored.
+                    WebClassFName(PathCount) = pStrDirName(FullPath) & "\" & ToolOutput
                 End If
                 s = GetProp(objItem.Properties, "FileName") & vbTab _
                 & GetProp(objItem.Properties, "CustomTool") & vbTab _
                 & GetProp(objItem.Properties, "CustomToolNamespace") & vbTab _
-                & TTT & vbTab _
-                & FFF & vbTab _
+                & ToolOutput & vbTab _
+                & FullPath & vbTab _
                 & GetProp(objItem.Properties, "Extension") & vbTab _
                 & GetProp(objItem.Properties, "Filesize") & vbTab _
                 & GetProp(objItem.Properties, "LocalPath") & vbTab _
@@ -190,7 +190,7 @@ Module PropToText
             Next
         Next
         FileClose(fno)
-        Return NN
+        Return PathCount
     End Function
 
     Private Function GetProp(ByVal nProperties As Properties, ByVal PropertyName As String) As String

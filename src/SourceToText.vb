@@ -301,9 +301,9 @@ Partial Module SourceToText
                 PrintFormInfo(EP, vFileName, SourceData)
             End If
 
-            ' SNN_DATA is 1, so this reads the first recorded class or module. With none recorded,
-            ' its Data is Nothing, which is not "Module", and the kind stays "LNF".
-            PrjItemKindStr = CStr(IIf(SourceData.ClassData(SNN_DATA).Data = SN_MODULE, "MNF", "LNF"))
+            ' This reads the first recorded class or module. With none recorded, its Data is
+            ' Nothing, which is not "Module", and the kind stays "LNF".
+            PrjItemKindStr = CStr(IIf(SourceData.ClassData(1).Data = SN_MODULE, "MNF", "LNF"))
             For i = 1 To WebClassFNameCnt
                 ' WebClassFName is 1-based up to WebClassFNameCnt. The full-path compare ignores
                 ' case, and the first match sets "WNF".
@@ -1005,7 +1005,7 @@ cont_PrintClassInfo:
 
         Dim LineNo As Integer
         Dim buf As String
-        Dim Xemt_d As String
+        Dim TailComment As String
 
         Dim FileNum As Short = FreeFile()
         If sOpenOutput(mPrjTmpDirName & SourceData.ClassName & "," & FileName & "." & CStr(IIf(FormType, "FRM", "BAS")), FileNum) Then
@@ -1041,7 +1041,7 @@ cont_PrintClassInfo:
                         Print(FileNum, nSrcData)
                     Else
                         If (SetDevData(devdata1, SNN_DATA) <> SN_PROC) And (pIndex(buf, C_COMMENT) = 0) Then
-                            Xemt_d = " " & C_COMMENT2 & nSrcData
+                            TailComment = " " & C_COMMENT2 & nSrcData
                         End If
                     End If
                 End If
@@ -1050,22 +1050,22 @@ cont_PrintClassInfo:
                     If devdata1 <> "" And Not pStrArg1LCmp("[", ExecLine) And pIndex(ExecLine, "]") = 0 Then
                         Print(FileNum, devdata1 & buf)
                         bBracket = True
-                        GoTo cont_PSJRC90
+                        GoTo cont_PrintSource
                     ElseIf bBracket Then
-                        If pIndex(ExecLine, "]") = 0 Then GoTo cont_PSJRC90
+                        If pIndex(ExecLine, "]") = 0 Then GoTo cont_PrintSource
                         Print(FileNum, buf)
                         bBracket = False
-                        GoTo cont_PSJRC90
+                        GoTo cont_PrintSource
                     ElseIf devdata1 <> "" And (IsBlacet(buf)) Then           '20170123Add
                         Print(FileNum, devdata1 & buf)
                         binBracket = True
-                        GoTo cont_PSJRC90
+                        GoTo cont_PrintSource
                     ElseIf binBracket Then
-                        If (IsBlacet(buf)) Or (ExecLine = "") Then GoTo cont_PSJRC90
+                        If (IsBlacet(buf)) Or (ExecLine = "") Then GoTo cont_PrintSource
                         If pIndex(SetDevData(devdata1, SNN_DATA), SN_END) <> 0 Then
                             binBracket = False
                             PrintLine(FileNum, buf & C_CRLF & devdata1)
-                            GoTo cont_PSJRC90
+                            GoTo cont_PrintSource
                         End If
 
                     End If
@@ -1075,11 +1075,11 @@ cont_PrintClassInfo:
                 End If
             End If
             ' Print writes without ending the line, so text printed earlier for this source line
-            ' and this PrintLine share one output line. Xemt_d is cleared only here, so a line
-            ' that jumps to cont_PSJRC90 carries it to the next line written.
-            PrintLine(FileNum, devdata1 & buf & Xemt_d & IIf(CodeComment <> "", vbCrLf & CodeComment, ""))
-            Xemt_d = ""
-cont_PSJRC90:
+            ' and this PrintLine share one output line. TailComment is cleared only here, so a line
+            ' that jumps to cont_PrintSource carries it to the next line written.
+            PrintLine(FileNum, devdata1 & buf & TailComment & IIf(CodeComment <> "", vbCrLf & CodeComment, ""))
+            TailComment = ""
+cont_PrintSource:
             EP.LineDown(1)  '1行移動
         Next
         FileClose(FileNum)
@@ -1104,7 +1104,7 @@ Exit_IsBlacet:
     ''' unchanged.
     ''' </summary>
     Private Function SetPreproExpr(ByVal LineData As String, ByVal Prepro As String) As String
-        Dim lnoprv As String = LineData
+        Dim OrgLineData As String = LineData
 
         LineData = pStrgSub(LineData, "(", "")
         LineData = pStrgSub(LineData, ")", "")
@@ -1116,16 +1116,16 @@ Exit_IsBlacet:
         ElseIf pStrCmpUCase(LineData, S_P_FALSE) Then
             Return Prepro & "False = True"
         Else
-            Return lnoprv
+            Return OrgLineData
         End If
 
     End Function
     'Let LineData be removed comment line.
     Private Function GetExecLine(ByVal LineData As String, Optional ByVal StartComment As Boolean = False) As String
-        Dim A As String
-        A = Trim(pExpand(LineData, 4))
-        If IsComment(A) Or StartComment Then A = pStrCutComment(A)
-        GetExecLine = Trim(A)
+        Dim ExecLine As String
+        ExecLine = Trim(pExpand(LineData, 4))
+        If IsComment(ExecLine) Or StartComment Then ExecLine = pStrCutComment(ExecLine)
+        GetExecLine = Trim(ExecLine)
     End Function
     '*
     Private Sub aInitSourceData(ByRef SourceData As SOURCEINFO)

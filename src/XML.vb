@@ -226,11 +226,11 @@ Friend Module XML
         'Namespace
         Dim i As Integer
         Dim nameSpaceEmt As XmlElement
-        Dim cenmt As XmlElement
-        cenmt = mkElement(CodeElementEmt, "CodeNamespaces")
+        Dim CodeNamespacesEmt As XmlElement
+        CodeNamespacesEmt = mkElement(CodeElementEmt, "CodeNamespaces")
         ' The SourceData arrays are read from index 1 up to their count. Index 0 is never written.
         For i = 1 To SourceData.nCount
-            nameSpaceEmt = mkElementAtt(cenmt, "CodeNamespace", SN_NAME, SourceData.NamespaceData(i).Name)
+            nameSpaceEmt = mkElementAtt(CodeNamespacesEmt, "CodeNamespace", SN_NAME, SourceData.NamespaceData(i).Name)
             mkElement(nameSpaceEmt, "Data", SourceData.NamespaceData(i).Data)
             mkElement(nameSpaceEmt, "FullName", SourceData.NamespaceData(i).FullName)
             ' Numbers and Booleans are turned into text when passed to mkElement. A value of 0 is
@@ -245,7 +245,7 @@ Friend Module XML
             mkElement(nameSpaceEmt, "Kind", SourceData.NamespaceData(i).Kind)
             nameSpaceEmt = Nothing
         Next
-        cenmt = Nothing
+        CodeNamespacesEmt = Nothing
 
         'Structure
         PrintXMLSourceStruct(SourceData.StructData, SourceData.sCount, "Struct", CodeElementEmt)
@@ -253,10 +253,10 @@ Friend Module XML
 
         'Class
         Dim classEmt As XmlElement
-        Dim cclasEmt As XmlElement
-        cclasEmt = mkElement(CodeElementEmt, "CodeClasses")
+        Dim CodeClassesEmt As XmlElement
+        CodeClassesEmt = mkElement(CodeElementEmt, "CodeClasses")
         For i = 1 To SourceData.lCount
-            classEmt = mkElementAtt(cclasEmt, "CodeClass", SN_NAME, SourceData.ClassData(i).Name)
+            classEmt = mkElementAtt(CodeClassesEmt, "CodeClass", SN_NAME, SourceData.ClassData(i).Name)
             mkElement(classEmt, "Access", SourceData.ClassData(i).Access)
             mkElement(classEmt, "Data", SourceData.ClassData(i).Data)
             mkElement(classEmt, "FullName", SourceData.ClassData(i).FullName)
@@ -272,33 +272,33 @@ Friend Module XML
             mkElement(classEmt, "IsCodeType", SourceData.ClassData(i).IsCodeType)
             classEmt = Nothing
         Next
-        cclasEmt = Nothing
+        CodeClassesEmt = Nothing
 
         'Enum
         PrintXMLSourceStruct(SourceData.EnumData, SourceData.eCount, "Enum", CodeElementEmt)
 
         ' Print CodeVariables
-        Dim cvEmt As XmlElement
-        Dim ccvarEmt As XmlElement
-        ccvarEmt = mkElement(CodeElementEmt, "CodeVariables")
+        Dim variableEmt As XmlElement
+        Dim CodeVariablesEmt As XmlElement
+        CodeVariablesEmt = mkElement(CodeElementEmt, "CodeVariables")
         For i = 1 To SourceData.cCount
-            cvEmt = mkElementAtt(ccvarEmt, "CodeVariable", SN_NAME, SourceData.CnstVarbData(i).Name)
-            mkElement(cvEmt, "Access", SourceData.CnstVarbData(i).Access)
-            mkElement(cvEmt, "Data", SourceData.CnstVarbData(i).Data)
-            mkElement(cvEmt, "FullName", SourceData.CnstVarbData(i).FullName)
-            mkElement(cvEmt, "StartLine", SourceData.CnstVarbData(i).StartLine)
-            mkElement(cvEmt, "EndLine", SourceData.CnstVarbData(i).EndLine)
-            mkElement(cvEmt, "InitExpression", SourceData.CnstVarbData(i).InitExpression)
-            mkElement(cvEmt, "Kind", SourceData.CnstVarbData(i).Kind)
-            mkElement(cvEmt, "InfoLocation", SourceData.CnstVarbData(i).InfoLocation)
-            mkElement(cvEmt, "DocComment", SourceData.CnstVarbData(i).DocComment)
-            mkElement(cvEmt, "Comment", SourceData.CnstVarbData(i).Comment)
-            mkElement(cvEmt, "ExtenderCATID", SourceData.CnstVarbData(i).ExtenderCATID)
-            mkElement(cvEmt, "IsCodeType", SourceData.CnstVarbData(i).IsCodeType)
-            mkElement(cvEmt, "IsShared", SourceData.CnstVarbData(i).IsShared)
-            cvEmt = Nothing
+            variableEmt = mkElementAtt(CodeVariablesEmt, "CodeVariable", SN_NAME, SourceData.CnstVarbData(i).Name)
+            mkElement(variableEmt, "Access", SourceData.CnstVarbData(i).Access)
+            mkElement(variableEmt, "Data", SourceData.CnstVarbData(i).Data)
+            mkElement(variableEmt, "FullName", SourceData.CnstVarbData(i).FullName)
+            mkElement(variableEmt, "StartLine", SourceData.CnstVarbData(i).StartLine)
+            mkElement(variableEmt, "EndLine", SourceData.CnstVarbData(i).EndLine)
+            mkElement(variableEmt, "InitExpression", SourceData.CnstVarbData(i).InitExpression)
+            mkElement(variableEmt, "Kind", SourceData.CnstVarbData(i).Kind)
+            mkElement(variableEmt, "InfoLocation", SourceData.CnstVarbData(i).InfoLocation)
+            mkElement(variableEmt, "DocComment", SourceData.CnstVarbData(i).DocComment)
+            mkElement(variableEmt, "Comment", SourceData.CnstVarbData(i).Comment)
+            mkElement(variableEmt, "ExtenderCATID", SourceData.CnstVarbData(i).ExtenderCATID)
+            mkElement(variableEmt, "IsCodeType", SourceData.CnstVarbData(i).IsCodeType)
+            mkElement(variableEmt, "IsShared", SourceData.CnstVarbData(i).IsShared)
+            variableEmt = Nothing
         Next
-        ccvarEmt = Nothing
+        CodeVariablesEmt = Nothing
 
         'Delegate
         'Function

@@ -83,14 +83,14 @@ Partial Module zzDebug
         objCW.Clear()
     End Sub
 
-    Sub ccc(ByVal ggs As EnvDTE.Globals)
+    Sub PutGlobalsLog(ByVal nGlobals As EnvDTE.Globals)
         Call PutLogInit("TEST")
         On Error Resume Next
         ' The loop always runs for indexes 1 to 30. A failing lookup does not stop it, because
         ' errors resume at the next statement.
         For k As Integer = 1 To 30
             Dim i As String = k
-            Dim t As String = ggs.VariableNames(k) & " : " & ggs(ggs.VariableNames(k))
+            Dim t As String = nGlobals.VariableNames(k) & " : " & nGlobals(nGlobals.VariableNames(k))
             ' An index whose lookup failed is not logged.
             If Err.Number = 0 Then Call PutLog(i, t)
             Err.Clear()
@@ -130,11 +130,12 @@ Partial Module zzDebug
     End Sub
 
     '========================================================================================
-    Public Sub ConfigurationManagerExample(ByVal DTE As DTE)
+    Public Sub GlobalsExample(ByVal DTE As DTE)
         Dim Globals As Globals = DTE.Globals
         Call PutLogInit("TEST")
         On Error Resume Next
-        ' This reads the same fixed 30 indexes as ccc, with errors resumed rather than raised.
+        ' This reads the same fixed 30 indexes as PutGlobalsLog, with errors resumed rather than
+        ' raised.
         For i As Integer = 1 To 30
             Dim s1 As String = i
             Dim s2 As String = Globals.VariableNames(i) & " ■ " & Globals(Globals.VariableNames(i))
@@ -148,7 +149,7 @@ Partial Module zzDebug
 
         On Error Resume Next
         Dim CE As CodeElement
-        Dim bi As Object
+        Dim ExtenderName As Object
         Dim i As Integer
 
         For Each CE In nCodeClass.ImplementedInterfaces
@@ -168,8 +169,8 @@ Partial Module zzDebug
             Call PutLog(nCodeClass.FullName & " : " & CE.Name, "要素4")
         Next
 
-        For Each bi In nCodeClass.ExtenderNames
-            Call PutLog(nCodeClass.FullName & " : " & bi, "要素5")
+        For Each ExtenderName In nCodeClass.ExtenderNames
+            Call PutLog(nCodeClass.FullName & " : " & ExtenderName, "要素5")
         Next
 
         For Each CE In nCodeClass.Attributes
