@@ -1,4 +1,4 @@
-Public Class RuleTests
+Public Class HelperTests
     <Fact>
     Public Sub IniReplacementReadsAndWritesWindowsStyleFiles()
         Dim IniFile As String = Path.Combine(AddInHost.NewDir("ini"), "Test.Ini")

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-Public Class JobTests
+Public Class AddInTests
     <Fact>
     Public Sub ProjectDialogListsSelectsAndCancels()
         Dim Host As New AddInHost()
