@@ -36,8 +36,6 @@ Module Module1
     Private gLayOutStat As Short
     Private mDisplayModel As Integer
 
-    Private mVBDPrj As Integer
-
     Public gPutXml As Boolean
 
     Public gDocDir As String
@@ -196,8 +194,7 @@ Module Module1
     End Function
 
     ''' <summary>
-    ''' Only target projects of the current language are collected, up to MAX_VBPCOUNT. mVBDPrj ends
-    ''' up describing the last target project found.
+    ''' Only target projects of the current language are collected, up to MAX_VBPCOUNT.
     ''' </summary>
     Private Sub SetnProjectMain(ByVal applicationObject As EnvDTE.DTE)
         mtProjectCount = 0
@@ -205,7 +202,6 @@ Module Module1
         Dim nProject As EnvDTE.Project
         For Each nProject In applicationObject.Solution.Projects
             If IsTargerPrj(nProject) And mtProjectCount < MAX_VBPCOUNT Then
-                mVBDPrj = IsTargerDPrj(nProjectIndex(nProject))
                 mtProjectCount = mtProjectCount + 1
                 mtProject(mtProjectCount) = nProject
             ElseIf nProjectIndex(nProject) = "ETP" Then
@@ -256,7 +252,6 @@ Module Module1
             If Not (nProjectItems.SubProject Is Nothing) Then
                 rProject = SetmtProject(nProjectItems.SubProject)
                 If IsTargerPrj(rProject) And mtProjectCount < MAX_VBPCOUNT Then
-                    mVBDPrj = IsTargerDPrj(nProjectIndex(rProject))
                     mtProjectCount = mtProjectCount + 1
                     mtProject(mtProjectCount) = rProject
                 End If
